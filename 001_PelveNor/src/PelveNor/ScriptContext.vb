@@ -1,0 +1,28 @@
+Namespace PelveNor
+Public Class ScriptContext
+    Private _vars As New Dictionary(Of String, Object)
+    Private _MainF As String
+    Public Sub New()
+
+    End Sub
+    ''' <summary>
+    ''' Keys become variable names in the script scope.
+    ''' </summary>
+    Public ReadOnly Property Vars() As Dictionary(Of String, Object)
+        Get
+            Return _vars
+        End Get
+    End Property
+    ''' <summary>
+    ''' Names the scope variable whose value Script.Execute returns after the run.
+    ''' </summary>
+    Public Property MainFunction() As String
+        Get
+            Return _MainF
+        End Get
+        Set(ByVal value As String)
+            _MainF = value
+        End Set
+    End Property
+End Class
+End Namespace

@@ -1,0 +1,36 @@
+Imports System.IO
+Imports PelveNor
+Imports System.Windows.Forms
+''' <summary>
+''' Interaction logic for Window1.xaml
+''' </summary>
+Partial Public Class Window1
+    Public Sub New()
+
+        ' This call is required by the designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+
+    End Sub
+    Private Script As Script
+    Private vars As New Dictionary(Of String, String)
+    Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button1.Click
+        Dim d As New OpenFileDialog()
+        If d.ShowDialog = System.Windows.Forms.DialogResult.OK Then
+            ' Cancelling keeps the previous script.
+            Script = New Script(New FileInfo(d.FileName))
+            TextBox1.Text = Script.Code
+        End If
+    End Sub
+
+    Private Sub Button2_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button2.Click
+        ' Needs a script opened first; each run appends, so earlier results remain.
+        ListBox1.Items.Add(Script.Execute(vars))
+    End Sub
+    Private Sub Button3_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button3.Click
+        ' Adding a name already present throws; names are case-sensitive and stay for every
+        ' later run.
+        vars.Add(TextBox2.Text, TextBox3.Text)
+    End Sub
+End Class

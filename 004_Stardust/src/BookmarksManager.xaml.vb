@@ -1,0 +1,2 @@
+Partial Public Class BookmarkManager : Inherits System.Windows.Window
+End Class
