@@ -68,6 +68,7 @@ Class InteropFileSystemWatcher
         End If
         FSW.IncludeSubdirectories = False
         FSW.Path = watpath
+        FSW.EnableRaisingEvents = True
     End Sub
 
     Public Sub FChanged(ByVal Arg1 As Object, ByVal Arg2 As FileSystemEventArgs) Handles FSW.Changed
