@@ -14,7 +14,7 @@ Partial Public Class Window1
 
     End Sub
     Private Script As Script
-    Private vars As New Dictionary(Of String, String)
+    Private vars As New ScriptContext
     Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button1.Click
         Dim d As New OpenFileDialog()
         If d.ShowDialog = System.Windows.Forms.DialogResult.OK Then
@@ -26,11 +26,12 @@ Partial Public Class Window1
 
     Private Sub Button2_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button2.Click
         ' Needs a script opened first; each run appends, so earlier results remain.
+        vars.MainFunction = TextBox2.Text
         ListBox1.Items.Add(Script.Execute(vars))
     End Sub
     Private Sub Button3_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button3.Click
         ' Adding a name already present throws; names are case-sensitive and stay for every
         ' later run.
-        vars.Add(TextBox2.Text, TextBox3.Text)
+        vars.Vars.Add(TextBox2.Text, TextBox3.Text)
     End Sub
 End Class
