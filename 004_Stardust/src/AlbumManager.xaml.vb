@@ -24,7 +24,7 @@ Public Class AlbumManager
                     End If
 
                     Dim AlbumAux As XDocument = <?xml version="1.0" encoding="utf-8"?>
-                                                <FeedList Title=<%= NewAlbum.TextBox3 %> Author=<%= My.User.Name %> Thumbnail="\Resources\albumthumb.png"></FeedList>
+                                                <FeedList Title=<%= NewAlbum.TextBox3.Text %> Author=<%= My.User.Name %> Thumbnail="\Resources\albumthumb.png"></FeedList>
                     Dim doc As XDocument = AlbumAux
                     ' This StreamWriter constructor overwrites a file that already exists at this
                     ' path.

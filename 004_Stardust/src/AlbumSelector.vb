@@ -14,6 +14,7 @@ Public Class AlbumSelector
     End Sub
 
     Private Sub AlbumSelector_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        General.LoadAlbums()
         For Each album As General.AlbumType In General.Albums.Values
             ' Only local albums are offered here; web albums never appear in the list.
             If album.IsLocalOrWeb = General.AlbumType.LocalOrWeb.Local Then

@@ -126,6 +126,11 @@ Public Class ImageControl
         ' used as the target file path.
         UpdateImage_Stream(Source, Image.Container)
     End Sub
+    Public Base As ImageObject
+    Public Sub New(ByVal Image As ImageObject)
+        Me.New(Image.OriginalUri)
+        Base = Image
+    End Sub
     Public Sub New(ByVal UriSource As Uri)
         InitializeComponent()
         ' The preview loads straight from the web address. The download below only writes a copy

@@ -13,7 +13,7 @@ Namespace My
         ''' </summary>
         Private s_Computer As New ThreadSafeObjectProvider(Of Global.Microsoft.VisualBasic.Devices.Computer)
         Private s_User As New ThreadSafeObjectProvider(Of Global.Microsoft.VisualBasic.ApplicationServices.User)
-        Private s_Windows As New ThreadSafeObjectProvider(Of MyWindows)
+        Private s_Windows As ThreadSafeObjectProvider(Of MyWindows)
         Private s_Log As New ThreadSafeObjectProvider(Of Global.Microsoft.VisualBasic.Logging.Log)
 
         ''' <summary>
@@ -21,7 +21,6 @@ Namespace My
         ''' These are not held on to, so forms can be garbage collected.
         ''' </summary>
         ''' <remarks>This collection is not instantiated, thus it takes no memory unless it is used.</remarks>
-        <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")> _
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
         Friend NotInheritable Class MyWindows
             ''' <summary>
@@ -64,7 +63,6 @@ Namespace My
             ''' ThreadStatic gives each thread its own table. It starts as Nothing on every thread,
             ''' which is why Create__Instance__ allocates it on demand.
             ''' </summary>
-            <Global.System.Diagnostics.DebuggerHidden()> _
             <Global.System.ThreadStatic()> _
             Private Shared s_WindowBeingCreated As Global.System.Collections.Hashtable
 
@@ -77,7 +75,7 @@ Namespace My
                 Return MyBase.GetHashCode
             End Function
             <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
-             Friend Overloads Function GetType() As Global.System.Type
+             Friend Overloads Function [GetType]() As Global.System.Type
                 Return GetType(MyWindows)
             End Function
             <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
@@ -191,6 +189,8 @@ Namespace My
         Friend ReadOnly Property Windows() As MyWindows
             <Global.System.Diagnostics.DebuggerHidden()> _
             Get
+                ' Made on first use: MyWindows names WPF windows, so My.Computer and My.User also work where WPF is absent.
+                If s_Windows Is Nothing Then s_Windows = New ThreadSafeObjectProvider(Of MyWindows)
                 Return s_Windows.GetInstance()
             End Get
         End Property
