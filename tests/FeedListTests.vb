@@ -7,8 +7,9 @@ Public Class FeedListTests
 
     Private Const Document As String =
         "<FeedList Title=""Trips"" Author=""Ana"" Thumbnail=""t.png"">" &
-        "<Feed Name=""b""><Header>B</Header><Text>second</Text><Image>b.png</Image><Author>Luis</Author></Feed>" &
-        "<Feed Name=""a""><Header>A</Header><Text>first &lt;b&gt;</Text><Image>a.png</Image></Feed>" &
+        "<Feed Name=""b""><Header>B</Header><Text>second</Text><Image>b.png</Image><Author>Luis</Author>" &
+        "<RedirectTo>r</RedirectTo><AdditionalInfo>i</AdditionalInfo></Feed>" &
+        "<Feed Name=""a""><Header>A</Header><Text>first &lt;b&gt;</Text></Feed>" &
         "</FeedList>"
 
     Private Shared Sub AssertTrips(List As FeedList)
@@ -29,7 +30,9 @@ Public Class FeedListTests
         AssertTrips(List)
         Assert.Equal("Luis", List(1).Author)
         List.SaveList(File)
-        AssertTrips(New FeedList(File))
+        Dim Saved As New FeedList(File)
+        AssertTrips(Saved)
+        Assert.Equal({"Luis", "r", "i"}, {Saved(1).Author, Saved(1).RedirectTo, Saved(1).AdditionalInfo})
     End Sub
 
     <Fact>
@@ -42,13 +45,14 @@ Public Class FeedListTests
             Dim Serve = Threading.Tasks.Task.Run(
                 Sub()
                     Dim Context = Listener.GetContext()
-                    Dim Bytes = Text.Encoding.UTF8.GetBytes(Document)
+                    Dim Bytes = Text.Encoding.UTF8.GetPreamble().Concat(Text.Encoding.UTF8.GetBytes(Document)).ToArray()
                     Context.Response.OutputStream.Write(Bytes, 0, Bytes.Length)
                     Context.Response.Close()
                 End Sub)
             AssertTrips(New FeedList(Address & "trips.xml"))
             Serve.Wait()
         End Using
+        Assert.Throws(Of WebException)(Function() New FeedList("https://localhost:" & Port & "/trips.xml"))
     End Sub
 
 End Class

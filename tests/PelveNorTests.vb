@@ -11,9 +11,9 @@ Public Class PelveNorTests
         Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName()))
     End Function
 
-    Private Shared Function WriteScript(Folder As DirectoryInfo, Code As String) As FileInfo
+    Private Shared Function WriteScript(Folder As DirectoryInfo, Code As String, Optional Language As String = "IronPython") As FileInfo
         Dim File = Path.Combine(Folder.FullName, "test.cf")
-        Dim Doc = <Script Language="IronPython">
+        Dim Doc = <Script Language=<%= Language %>>
                       <References><Reference Name="lib">\lib\a.dll</Reference></References>
                       <Code><%= Code %></Code>
                       <ScriptInformation>
@@ -39,6 +39,9 @@ Public Class PelveNorTests
         Dim Script As New Script(WriteScript(Folder, "result = greeting + ' ' + lib"))
         Assert.Equal(Script.Languages.IronPython, Script.Language)
         Assert.Equal("hello " & Folder.FullName & "\lib\a.dll", Run(Script, "result"))
+        Dim Native As New Script(WriteScript(Folder, "x = 1", "WelmeroScript"))
+        Assert.Equal(Script.Languages.WelmeroScript, Native.Language)
+        Assert.Equal("x = 1", Native.Code)
     End Sub
 
     <Fact>

@@ -33,6 +33,8 @@ Public Class StardustTests
         Assert.Equal(DialogResult.OK, Accepting(Selector, Sub()
                                                                Dim Albums = CType(Field(Selector, "ComboBox1"), ComboBox)
                                                                Listed.AddRange(Albums.Items.Cast(Of String))
+                                                               ' OK before an album is chosen keeps the dialog open.
+                                                               Selector.AcceptButton.PerformClick()
                                                                Albums.Text = "Trips"
                                                            End Sub))
         Assert.Equal({"Family", "Trips"}, Listed.OrderBy(Function(t) t))
@@ -57,6 +59,9 @@ Public Class StardustTests
         Dim Dialog As New AddWebAlbum
         Assert.Equal(DialogResult.OK, Accepting(Dialog, Sub() Field(Dialog, "TextBox1").Text = "http://localhost/"))
         Assert.Equal("http://localhost/", Dialog.SelectedAlbum)
+        Dim Relative As New AddWebAlbum
+        Assert.Equal(DialogResult.Cancel, Accepting(Relative, Sub() Field(Relative, "TextBox1").Text = "localhost"))
+        Assert.Null(Relative.SelectedAlbum)
     End Sub
 
     <Fact>

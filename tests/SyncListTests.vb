@@ -28,15 +28,26 @@ Public Class SyncListTests
     <Fact>
     Public Sub ChangedFileIsReloadedAndReported()
         Dim Folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
-        Dim ListFile = Path.Combine(Folder, "list.xml")
+        Dim ListFile = Path.Combine(Folder, "list.xml"), OtherFile = Path.Combine(Folder, "other.xml")
         File.WriteAllText(ListFile, "<List>old</List>")
+        File.WriteAllText(OtherFile, "<List>old</List>")
         Dim List As New SyncList(Folder, ListFile)
         Dim Reported As XDocument = Nothing
         AddHandler List.ListFileChanged, Sub(sender, e) Reported = e
         ' One write of the same length, so the watcher sees one change and one box opens at a time.
-        Using Writer As New FileStream(ListFile, FileMode.Open)
-            Writer.Write(Text.Encoding.UTF8.GetBytes("<List>new</List>"), 0, 16)
-        End Using
+        Dim Rewrite = Sub(Name As String, Content As String)
+                          Using Writer As New FileStream(Name, FileMode.Open)
+                              Writer.Write(Text.Encoding.UTF8.GetBytes(Content), 0, 16)
+                          End Using
+                      End Sub
+        ' Another file of the folder changes first; its box is closed before the list file is written.
+        Rewrite(OtherFile, "<List>oth</List>")
+        Dim Seen = False
+        PressingOk(Function()
+                       Seen = Seen OrElse Application.OpenForms.Count > 0
+                       Return Seen AndAlso Application.OpenForms.Count = 0
+                   End Function)
+        Rewrite(ListFile, "<List>new</List>")
         Assert.True(PressingOk(Function() Reported IsNot Nothing) >= 2)
         Assert.Equal("new", Reported.Root.Value)
     End Sub

@@ -25,7 +25,8 @@ Partial Public Class Window1
     End Sub
 
     Private Sub Button2_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button2.Click
-        ' Needs a script opened first; each run appends, so earlier results remain.
+        ' Does nothing until a script is opened; each run appends, so earlier results remain.
+        If Script Is Nothing Then Return
         vars.MainFunction = TextBox2.Text
         ListBox1.Items.Add(Script.Execute(vars))
     End Sub

@@ -37,8 +37,8 @@ Public Class SyncList
     Public Event ListFileChanged(ByVal sender As Object, ByVal e As Xml.Linq.XDocument)
 
     Public Sub _listchanged(ByVal sender As Object, ByVal e As FileInfo) Handles fsWatcher.FileChanged
-        ' Loads whichever file in the watched folder raised the change, not only _WatchingFile,
-        ' and replaces data with it.
+        ' Only a change of _WatchingFile reloads data; other files in the watched folder are passed over.
+        If Not String.Equals(e.FullName, Path.GetFullPath(_WatchingFile), StringComparison.OrdinalIgnoreCase) Then Exit Sub
         data = XDocument.Load(e.FullName)
         MsgBox(e.FullName)
         ' sender arrives as Nothing, because the watcher never passes itself.

@@ -33,6 +33,7 @@ Public Class AlbumManager
                     sw.Close()
                 End If
             Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
 
         End If

@@ -2,7 +2,8 @@ Public Class AlbumSelector
     Public SelectedAlbum As General.AlbumType = Nothing
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         ' The combo text is the key into General.Albums, so each listed entry must match a key
-        ' exactly.
+        ' exactly; text that matches none keeps the dialog open.
+        If Not General.Albums.ContainsKey(ComboBox1.Text) Then Return
         SelectedAlbum = General.Albums.Item(ComboBox1.Text)
         DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()

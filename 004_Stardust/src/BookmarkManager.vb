@@ -77,14 +77,14 @@ Class BookmarkManager
           Dim writer As New System.IO.StreamWriter(Path)
           writer.Write(Doc.ToString)
           writer.Close()
-          bSections.Add(ID.InputText, Path)
+          bSections(ID.InputText) = Path
           ' Subscribers receive the live dictionary itself.
           RaiseEvent ListUpdated(bSections)
-          ListBox1.Items.Add(ID.InputText)
+          If Not ListBox1.Items.Contains(ID.InputText) Then ListBox1.Items.Add(ID.InputText)
         End If
       End If
     Catch ex As Exception
-
+      MsgBox(ex.Message)
     End Try
 
   End Sub
@@ -119,9 +119,11 @@ Class BookmarkManager
             Let val = _image.@<TypeOf>
 
         For Each it In Images
-          ' Each Image element must hold an absolute URI. A bad one ends the load there, leaving
-          ' the earlier images listed.
-          Dim CurImage As New ImageObject(New Uri(it._image.Value))
+          ' Each Image element must hold an absolute URI. A bad one is skipped, and the next save
+          ' leaves it out.
+          Dim ImageUri As Uri = Nothing
+          If Not Uri.TryCreate(it._image.Value, UriKind.Absolute, ImageUri) Then Continue For
+          Dim CurImage As New ImageObject(ImageUri)
           CurSection.Add(CurImage)
           ListBox2.Items.Add(New ImageControl(CurImage))
         Next

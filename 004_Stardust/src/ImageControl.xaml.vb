@@ -25,7 +25,7 @@ Public Class ImageControl
             ConvertImage.DecodePixelHeight = PixelHeight
         End If
         If PixelWidth > 0 Then
-            ConvertImage.DecodePixelHeight = PixelWidth
+            ConvertImage.DecodePixelWidth = PixelWidth
         End If
         ConvertImage.EndInit()
     End Function
@@ -37,7 +37,7 @@ Public Class ImageControl
             ConvertImage.DecodePixelHeight = PixelHeight
         End If
         If PixelWidth > 0 Then
-            ConvertImage.DecodePixelHeight = PixelWidth
+            ConvertImage.DecodePixelWidth = PixelWidth
         End If
         ConvertImage.EndInit()
     End Function

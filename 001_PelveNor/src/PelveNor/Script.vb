@@ -87,12 +87,13 @@ Public Class Script
             ' Enum.Parse is case-sensitive; an absent or unknown Language attribute throws here.
             ScriptLanguage = [Enum].Parse(GetType(Languages), Lang)
             _Language = ScriptLanguage
-            ' Only IronPython gets an engine in this constructor.
+            ' Only IronPython gets an engine in this constructor; for the other languages the caller
+            ' assigns ScriptEngine and Scope before Execute.
             Select Case ScriptLanguage
                 Case Languages.IronPython
                     ScriptEngine = IronPython.Hosting.Python.CreateEngine
             End Select
-            Scope = ScriptEngine.CreateScope()
+            If ScriptEngine IsNot Nothing Then Scope = ScriptEngine.CreateScope()
             For Each i In References
                 Dim disk As String = i.Value
                 ' A leading backslash means relative to the script folder, so "\lib\a.dll" beside

@@ -25,8 +25,9 @@ Namespace My
         Friend NotInheritable Class MyWindows
             ''' <summary>
             ''' Creates the window lazily on first access. Each type it creates is recorded in a
-            ''' table for this thread. If the type is already recorded, the call throws instead of
-            ''' creating it again, so a window's constructor cannot reach itself through My.Windows.
+            ''' table for this thread while its constructor runs. If the type is already recorded, the
+            ''' call throws instead of creating it again, so a window's constructor cannot reach itself
+            ''' through My.Windows.
             ''' </summary>
             <Global.System.Diagnostics.DebuggerHidden()> _
             Private Shared Function Create__Instance__(Of T As {New, Global.System.Windows.Window})(ByVal instance As T) As T
@@ -39,7 +40,11 @@ Namespace My
                         s_WindowBeingCreated = New Global.System.Collections.Hashtable()
                     End If
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 End If
                 Return instance
             End Function
