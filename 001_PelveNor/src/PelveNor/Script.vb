@@ -76,7 +76,6 @@ Public Class Script
     ''' <summary>Crea una nueva instancia de un Script</summary>
     ''' <param name="File">Fichero del script</param>
     Public Sub New(File As FileInfo)
-        Dim ScriptLanguage As Languages
         _BaseFile = File
         _ScriptInfo = New ScriptInformation(File.FullName)
         With XDocument.Load(File.FullName)
@@ -85,22 +84,21 @@ Public Class Script
                     Select item.Value, Name = item.@Name
             Dim Lang As String = .<Script>.@Language
             ' Enum.Parse is case-sensitive; an absent or unknown Language attribute throws here.
-            ScriptLanguage = [Enum].Parse(GetType(Languages), Lang)
-            _Language = ScriptLanguage
+            _Language = [Enum].Parse(GetType(Languages), Lang)
             ' Only IronPython gets an engine in this constructor; for the other languages the caller
             ' assigns ScriptEngine and Scope before Execute.
-            Select Case ScriptLanguage
+            Select Case _Language
                 Case Languages.IronPython
                     ScriptEngine = IronPython.Hosting.Python.CreateEngine
             End Select
             If ScriptEngine IsNot Nothing Then Scope = ScriptEngine.CreateScope()
             For Each i In References
-                Dim disk As String = i.Value
+                Dim ReferencePath As String = i.Value
                 ' A leading backslash means relative to the script folder, so "\lib\a.dll" beside
                 ' C:\s\x.cf becomes C:\s\lib\a.dll.
-                If disk.StartsWith("\") Then disk = String.Format("{0}{1}", _BaseFile.Directory, i.Value)
+                If ReferencePath.StartsWith("\") Then ReferencePath = String.Format("{0}{1}", _BaseFile.Directory, i.Value)
                 ' A repeated or missing Name attribute throws here and aborts construction.
-                _References.Add(i.Name, disk)
+                _References.Add(i.Name, ReferencePath)
             Next
             ' Nothing if the Code element is absent.
             _Code = .<Script>.<Code>.Value
@@ -125,9 +123,9 @@ Public Class Script
                 From item In ...<References>.<Reference> _
                     Select item.Value, Name = item.@Name
             For Each i In References
-                Dim disk As String = i.Value
-                If disk.StartsWith("\") Then disk = String.Format("{0}{1}", _BaseFile.Directory, i.Value)
-                _References.Add(i.Name, disk)
+                Dim ReferencePath As String = i.Value
+                If ReferencePath.StartsWith("\") Then ReferencePath = String.Format("{0}{1}", _BaseFile.Directory, i.Value)
+                _References.Add(i.Name, ReferencePath)
             Next
             _Code = .<Script>.<Code>.Value
         End With

@@ -1,7 +1,7 @@
 Namespace PelveNor
 Public Class ScriptContext
     Private _vars As New Dictionary(Of String, Object)
-    Private _MainF As String
+    Private _MainFunction As String
     Public Sub New()
 
     End Sub
@@ -18,10 +18,10 @@ Public Class ScriptContext
     ''' </summary>
     Public Property MainFunction() As String
         Get
-            Return _MainF
+            Return _MainFunction
         End Get
         Set(ByVal value As String)
-            _MainF = value
+            _MainFunction = value
         End Set
     End Property
 End Class

@@ -28,46 +28,39 @@ Public Class ScriptInformation
     ''' <param name="ScriptFile">Archivo de script</param>
     Public Sub New(ScriptFile As String)
         ' Each field is read separately, so a failure in one leaves the others intact.
-        _baseFile = _
-            New FileInfo(ScriptFile)
+        _baseFile = New FileInfo(ScriptFile)
         With XDocument.Load(ScriptFile)
             Try
                 ' Value yields Nothing when the element is absent, so this stays Nothing rather
                 ' than empty.
-                _author = CStr(.<Script>.<ScriptInformation>.<Author>.Value)
+                _author = .<Script>.<ScriptInformation>.<Author>.Value
             Catch ex As Exception
                 _author = ""
             End Try
             Try
-                _licence = CStr(.<Script>.<ScriptInformation>.<Licence>.Value)
+                _licence = .<Script>.<ScriptInformation>.<Licence>.Value
             Catch ex As Exception
                 _licence = ""
             End Try
             Try
                 ' An absent element or malformed URI throws and is swallowed, leaving the field
                 ' Nothing.
-                Dim helpUri As Uri = _
-                    New Uri(CStr(.<Script>.<ScriptInformation>.<HelpUri>.Value), UriKind.RelativeOrAbsolute)
-                _HelpUri = helpUri
+                _HelpUri = New Uri(.<Script>.<ScriptInformation>.<HelpUri>.Value, UriKind.RelativeOrAbsolute)
             Catch ex As Exception
 
             End Try
             ' Same rule as HelpUri.
             Try
-                Dim homePage As Uri = _
-                                    New Uri(CStr(.<Script>.<ScriptInformation>.<HomePage>.Value), UriKind.RelativeOrAbsolute)
-                _homepage = homePage
+                _homepage = New Uri(.<Script>.<ScriptInformation>.<HomePage>.Value, UriKind.RelativeOrAbsolute)
             Catch ex As Exception
 
             End Try
             Try
-                Dim img As String = CStr(.<Script>.<ScriptInformation>.<ImageUri>.Value)
+                Dim img As String = .<Script>.<ScriptInformation>.<ImageUri>.Value
                 ' A leading backslash resolves against the script folder, as with references; an
                 ' absent element throws on StartsWith and is swallowed.
                 If img.StartsWith("\") Then img = String.Format("{0}{1}", _baseFile.Directory, img)
-                Dim imageUri As Uri = _
-                New Uri(img, UriKind.RelativeOrAbsolute)
-                _imageUri = imageUri
+                _imageUri = New Uri(img, UriKind.RelativeOrAbsolute)
             Catch ex As Exception
 
             End Try

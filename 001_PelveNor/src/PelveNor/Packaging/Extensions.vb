@@ -17,7 +17,7 @@ Public Module Extensions
     <System.Runtime.CompilerServices.Extension()> _
     Public Sub Unpackage(File As System.IO.FileInfo, OutputDir As String)
         Dim FileLoad As String = File.FullName
-        Dim FileInfo As System.IO.FileInfo
+        Dim EntryFile As System.IO.FileInfo
         Console.WriteLine("Extracting file {0} to {1}", FileLoad, OutputDir)
         Dim CfScript As String = ""
         Dim BaseDir As String = System.IO.Path.GetFullPath(If(String.IsNullOrEmpty(OutputDir), ".", OutputDir))
@@ -34,9 +34,9 @@ Public Module Extensions
                     Throw New System.IO.IOException(String.Format("Entry {0} lies outside {1}", e.FileName, BaseDir))
                 End If
                 e.Extract(OutputDir, ExtractExistingFileAction.OverwriteSilently)
-                FileInfo = New IO.FileInfo(e.FileName)
+                EntryFile = New IO.FileInfo(e.FileName)
                 ' Used only to detect whether the archive held at least one .cf file.
-                If (FileInfo.Extension = ".cf") Then CfScript = String.Format("{0}\{1}", OutputDir, FileInfo.Name)
+                If (EntryFile.Extension = ".cf") Then CfScript = String.Format("{0}\{1}", OutputDir, EntryFile.Name)
             Next
             If CfScript = "" Then Throw New Exceptions.NoScriptFileFound(File.Name)
         End Using

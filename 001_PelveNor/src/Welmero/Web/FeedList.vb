@@ -129,11 +129,11 @@ Public Class FeedList
 
         If Source.StartsWith("http://") OrElse Source.StartsWith("https://") Then
             Dim webClient As System.Net.WebClient = New System.Net.WebClient
-            Dim by() As Byte
-            by = webClient.DownloadData(Source)
+            Dim Data() As Byte
+            Data = webClient.DownloadData(Source)
             ' The bytes are decoded as UTF-8 whatever encoding the XML declaration names; a leading
             ' byte order mark is dropped.
-            XmlContent = (New System.Text.UTF8Encoding(True)).GetString(by).TrimStart(ChrW(&HFEFF))
+            XmlContent = (New System.Text.UTF8Encoding(True)).GetString(Data).TrimStart(ChrW(&HFEFF))
         Else
             Dim sr As System.IO.StreamReader = New System.IO.StreamReader(Source)
             XmlContent = sr.ReadToEnd
