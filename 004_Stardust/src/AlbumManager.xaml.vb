@@ -14,18 +14,16 @@ Public Class AlbumManager
 
         If NewAlbum.ShowDialog = Windows.Forms.DialogResult.OK Then
             Try
-                Dim di As New DirectoryInfo(General.StardustDir + "\Albums")
                 Dim fi As New FileInfo(NewAlbum.SelectedAlbum)
                 ' A file is written only when it sits directly in the Albums folder; any other
                 ' path is skipped with no message.
-                If fi.Directory.FullName = di.FullName Then
+                If fi.Directory.FullName = DirInfo.FullName Then
                     If Not DirInfo.Exists Then
                         DirInfo.Create()
                     End If
 
-                    Dim AlbumAux As XDocument = <?xml version="1.0" encoding="utf-8"?>
-                                                <FeedList Title=<%= NewAlbum.TextBox3.Text %> Author=<%= My.User.Name %> Thumbnail="\Resources\albumthumb.png"></FeedList>
-                    Dim doc As XDocument = AlbumAux
+                    Dim doc As XDocument = <?xml version="1.0" encoding="utf-8"?>
+                                           <FeedList Title=<%= NewAlbum.TextBox3.Text %> Author=<%= My.User.Name %> Thumbnail="\Resources\albumthumb.png"></FeedList>
                     ' This StreamWriter constructor overwrites a file that already exists at this
                     ' path.
                     Dim sw As New System.IO.StreamWriter(fi.FullName)

@@ -51,16 +51,16 @@ Class BookmarkManager
 
   Private Sub mnu_CreateSection_Click(sender As Object, e As System.Windows.RoutedEventArgs)
     Try
-      Dim ID As New InputDialog
-      If ID.ShowDialog("Create bookmark section", "Write the title of the new bookmark section", "") = Windows.Forms.DialogResult.OK Then
+      Dim Dialog As New InputDialog
+      If Dialog.ShowDialog("Create bookmark section", "Write the title of the new bookmark section", "") = Windows.Forms.DialogResult.OK Then
         ' For example, the title "Trips" gives StardustDir\Bookmarks\Trips.sil.
-        Dim Path As String = $"{General.StardustDir}\{"Bookmarks"}\{ID.InputText}.sil"
+        Dim Path As String = $"{General.StardustDir}\Bookmarks\{Dialog.InputText}.sil"
         Dim f As New IO.FileInfo(Path)
         Dim [continue] As Boolean = False
         If f.Exists Then
-          Dim q = MsgBox("If you continue creating this bookmark section another one will be lost." & vbNewLine & "Do you want no continue creating this section?", MsgBoxStyle.YesNo)
+          Dim Answer = MsgBox("If you continue creating this bookmark section another one will be lost." & vbNewLine & "Do you want no continue creating this section?", MsgBoxStyle.YesNo)
 
-          If q = MsgBoxResult.Yes Then
+          If Answer = MsgBoxResult.Yes Then
             [continue] = True
           Else
             [continue] = False
@@ -72,15 +72,15 @@ Class BookmarkManager
         If [continue] Then
 
           Dim Doc = <?xml version="1.0" encoding="utf-8"?>
-                    <ImageList Title=<%= ID.InputText %>></ImageList>
+                    <ImageList Title=<%= Dialog.InputText %>></ImageList>
 
           Dim writer As New System.IO.StreamWriter(Path)
           writer.Write(Doc.ToString)
           writer.Close()
-          bSections(ID.InputText) = Path
+          bSections(Dialog.InputText) = Path
           ' Subscribers receive the live dictionary itself.
           RaiseEvent ListUpdated(bSections)
-          If Not ListBox1.Items.Contains(ID.InputText) Then ListBox1.Items.Add(ID.InputText)
+          If Not ListBox1.Items.Contains(Dialog.InputText) Then ListBox1.Items.Add(Dialog.InputText)
         End If
       End If
     Catch ex As Exception
@@ -96,8 +96,8 @@ Class BookmarkManager
     ListBox2.Items.Clear()
     ' The path and key are both read from the selection before ListBox1 loses it.
     Dim Path = bSections(ListBox1.SelectedItem.ToString)
-    Dim FileI As New IO.FileInfo(Path)
-    FileI.Delete()
+    Dim SectionFile As New IO.FileInfo(Path)
+    SectionFile.Delete()
     bSections.Remove(ListBox1.SelectedItem.ToString)
     ListBox1.Items.Remove(ListBox1.SelectedItem)
     RaiseEvent ListUpdated(bSections)
@@ -112,17 +112,16 @@ Class BookmarkManager
         ListBox2.Items.Clear()
         CurSection.Clear()
         Dim Path As String = bSections(ListBox1.SelectedItem.ToString)
-        Dim DataS = Xml.Linq.XDocument.Load(Path)
-        CurTitle = DataS.<ImageList>.@Title
+        Dim SectionDoc = Xml.Linq.XDocument.Load(Path)
+        CurTitle = SectionDoc.<ImageList>.@Title
 
-        Dim Images = From _image In DataS...<Image>
-            Let val = _image.@<TypeOf>
+        Dim Images = SectionDoc...<Image>
 
         For Each it In Images
           ' Each Image element must hold an absolute URI. A bad one is skipped, and the next save
           ' leaves it out.
           Dim ImageUri As Uri = Nothing
-          If Not Uri.TryCreate(it._image.Value, UriKind.Absolute, ImageUri) Then Continue For
+          If Not Uri.TryCreate(it.Value, UriKind.Absolute, ImageUri) Then Continue For
           Dim CurImage As New ImageObject(ImageUri)
           CurSection.Add(CurImage)
           ListBox2.Items.Add(New ImageControl(CurImage))
@@ -147,10 +146,10 @@ Class BookmarkManager
       Try
 
         Dim BookmarkList = Xml.Linq.XDocument.Load(iFile.FullName)
-        Dim TitleS = BookmarkList.<ImageList>.@Title
+        Dim SectionTitle = BookmarkList.<ImageList>.@Title
 
-        bSections.Add(TitleS, iFile.FullName)
-        ListBox1.Items.Add(TitleS)
+        bSections.Add(SectionTitle, iFile.FullName)
+        ListBox1.Items.Add(SectionTitle)
       Catch ex As Exception
 
       End Try

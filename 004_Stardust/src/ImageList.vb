@@ -14,10 +14,10 @@ Public Class ImageList : Inherits List(Of ImageObject)
   ''' Returns the local path for file URIs only. For any other URI the function returns Nothing.
   ''' </summary>
   Public Function GetUriString(index As Integer) As String
-    Dim t = MyBase.Item(index).OriginalUri
+    Dim ImageUri = MyBase.Item(index).OriginalUri
 
-    If t.IsFile Then
-      Return t.LocalPath
+    If ImageUri.IsFile Then
+      Return ImageUri.LocalPath
 
     End If
   End Function
