@@ -14,12 +14,12 @@ Partial Public Class Window1
 
     End Sub
     Private Script As Script
-    Private vars As New ScriptContext
+    Private Context As New ScriptContext
     Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button1.Click
-        Dim d As New OpenFileDialog()
-        If d.ShowDialog = System.Windows.Forms.DialogResult.OK Then
+        Dim Dialog As New OpenFileDialog()
+        If Dialog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
             ' Cancelling keeps the previous script.
-            Script = New Script(New FileInfo(d.FileName))
+            Script = New Script(New FileInfo(Dialog.FileName))
             TextBox1.Text = Script.Code
         End If
     End Sub
@@ -27,12 +27,12 @@ Partial Public Class Window1
     Private Sub Button2_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button2.Click
         ' Does nothing until a script is opened; each run appends, so earlier results remain.
         If Script Is Nothing Then Return
-        vars.MainFunction = TextBox2.Text
-        ListBox1.Items.Add(Script.Execute(vars))
+        Context.MainFunction = TextBox2.Text
+        ListBox1.Items.Add(Script.Execute(Context))
     End Sub
     Private Sub Button3_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button3.Click
         ' Adding a name already present throws; names are case-sensitive and stay for every
         ' later run.
-        vars.Vars.Add(TextBox2.Text, TextBox3.Text)
+        Context.Vars.Add(TextBox2.Text, TextBox3.Text)
     End Sub
 End Class

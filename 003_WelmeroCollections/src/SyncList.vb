@@ -57,17 +57,17 @@ Class InteropFileSystemWatcher
     Public Event FileDeleted(ByVal sender As Object, ByVal File As FileInfo)
     Public Event FileRenamed(ByVal sender As Object, ByVal File As FileInfo)
 
-    Public Sub New(Optional ByVal FileName As String = "")
+    Public Sub New(Optional ByVal FolderPath As String = "")
         FSW = New System.IO.FileSystemWatcher
 
-        Dim watpath As String = ""
-        If FileName = "" Then
-            watpath = My.Computer.FileSystem.SpecialDirectories.MyPictures
+        Dim WatchedPath As String = ""
+        If FolderPath = "" Then
+            WatchedPath = My.Computer.FileSystem.SpecialDirectories.MyPictures
         Else
-            watpath = FileName
+            WatchedPath = FolderPath
         End If
         FSW.IncludeSubdirectories = False
-        FSW.Path = watpath
+        FSW.Path = WatchedPath
         FSW.EnableRaisingEvents = True
     End Sub
 
